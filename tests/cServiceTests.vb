@@ -68,8 +68,9 @@ Public Class cServiceTests
     Public Sub StartAndStop_WriteEventLogAndProtocol()
         Dim oService As New cService
         oService.DoStart("-nostartdelay", "-p")
-        Assert.Equal(EventLogEntryType.Information, Entries(100).Single.EntryType)
-        Assert.Contains("Version " & GetType(serviceMain).Assembly.GetName.Version.ToString, Entries(100).Single.Message)
+        Dim oStart As EventLogEntry = Entries(100).Single
+        Assert.Equal(EventLogEntryType.Information, oStart.EntryType)
+        Assert.Contains("Version " & GetType(serviceMain).Assembly.GetName.Version.ToString, oStart.Message)
         WaitFor(Function() Protocol().Length = 1)
         Assert.Contains("gestartet", Protocol()(0))
 
