@@ -104,11 +104,12 @@ Public Class serviceMain
                     End If
                 Next
                 ' The checker is started only if this last check returns False. Any exception here
-                ' is swallowed so the form still starts.
+                ' is written to the event log (event 300) so the form still starts.
                 If cDefaultFunctions.CloseProcess(sFile, True) = False Then
                     Process.Start(sFile, "FROM_SERVICE")
                 End If
-            Catch
+            Catch ex As Exception
+                cLog.WriteEventLog("talreDex_Checker konnte nicht neu gestartet werden." & vbNewLine & ex.Message, EventLogEntryType.Error, 300)
             End Try
         End If
 

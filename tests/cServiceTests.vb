@@ -93,6 +93,16 @@ Public Class cServiceTests
     End Sub
 
     <Fact>
+    Public Sub Start_CheckerCannotStart_WritesError()
+        'Eine Checker-Datei, die sich nicht ausführen lässt
+        IO.File.WriteAllText(sChecker, "")
+        Dim oService As New cService
+        oService.DoStart("-nostartdelay")
+        WaitFor(Function() Entries(300).Length = 1)
+        oService.DoStop()
+    End Sub
+
+    <Fact>
     Public Sub StopBeforeStart_EndsCleanly()
         Dim oChecker As Process = StartChecker()
         Call New cService().DoStop()
